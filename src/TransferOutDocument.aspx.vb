@@ -787,8 +787,13 @@ Partial Public Class Inventory_TransferOutDocument
         ''''''''''''''''''''' New Store
 
         objInv.ListInventoryViewForSelectInventory(ddlInv.SelectedValue, DocumentTypeID, ListInv, mgs)
+        ddlToInv.Items.Clear()
         ddlToInv.Items.Insert(0, "Select:")
         ddlToInv.Items(0).Value = 0
+        For i As Integer = 0 To ListInv.Count - 1
+            ddlToInv.Items.Insert(i + 1, ListInv(i).InventoryName)
+            ddlToInv.Items(i + 1).Value = ListInv(i).InventoryID
+        Next
 
 
     End Sub

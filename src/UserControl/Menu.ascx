@@ -1,0 +1,2 @@
+<%@ Control Language="C#" Inherits="UserControl_Menu" %>
+<div class="menu"><a href="TransferOutDocument.aspx">Inventory</a></div>
