@@ -19,6 +19,7 @@ fi
 dotnet build src/App.vbproj -nologo -v q
 cp stubs/logout.aspx src/logout.aspx
 pkill -f fastcgi-mono-server4 || true
+while pgrep -f fastcgi-mono-server4 >/dev/null; do sleep 1; done
 MONO_IOMAP=all nohup fastcgi-mono-server4 /applications=/:"$top/src" /socket=tcp:127.0.0.1:9000 > /tmp/fastcgi-mono.log 2>&1 &
 cat > /etc/nginx/sites-enabled/default <<NGINX
 server {

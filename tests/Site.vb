@@ -1,5 +1,3 @@
-Imports System.Net
-Imports System.Net.Http
 Imports MySql.Data.MySqlClient
 
 ''ไคลเอนต์ HTTP ของเว็บที่รันอยู่ (start.sh) และฐานข้อมูลของเว็บ

@@ -1,5 +1,3 @@
-Imports System.Net
-
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''ทดสอบงานของหน้า TransferOutDocument.aspx ผ่าน HTTP กับเว็บที่รันอยู่
