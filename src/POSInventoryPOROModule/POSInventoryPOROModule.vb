@@ -8,7 +8,6 @@ Namespace POSInventoryPOROModule
         Dim objCnn As MySqlConnection
         Dim staffID As Integer
         Dim invID As Integer
-        Dim langID As Integer
 
         ''สิทธิ์ของ role ของพนักงาน
         Public StaffCanPODocument As Boolean
@@ -20,7 +19,6 @@ Namespace POSInventoryPOROModule
             Me.objCnn = objCnn
             Me.staffID = staffID
             Me.invID = invID
-            Me.langID = langID
             Dim dt As DataTable = objDB.List("SELECT r.CanCreateDocument, r.CanApproveDocument, r.CanCancelDocument FROM staffs s " &
                 "INNER JOIN staffrole r ON r.StaffRoleID=s.StaffRoleID WHERE s.StaffID=@p0", objCnn, staffID)
             If dt.Rows.Count > 0 Then
@@ -67,7 +65,6 @@ Namespace POSInventoryPOROModule
             If foundDocument = False Then
                 docData = New Document_Data
                 docData.DocumentInventoryID = invID
-                docData.DocumentToInventoryID = 0
             End If
             Return foundDocument
         End Function
