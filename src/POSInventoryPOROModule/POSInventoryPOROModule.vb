@@ -76,18 +76,20 @@ Namespace POSInventoryPOROModule
 
         ''สร้างเอกสารโอนจากเอกสารขอโอนที่ยังมีสถานะ documentStatusId
         Function NewTransferDocument(ByVal documentTypeID As Integer, ByVal invID As Integer, ByVal documentId As Integer, ByVal documentShopId As Integer, ByVal documentStatusId As Integer, ByVal refDocumentShopID As Integer, ByRef docData As Document_Data, ByRef resultText As String) As Boolean
+            Dim functionReturnValue As Boolean = Nothing
             Dim dt As DataTable = objDB.List("SELECT InventoryID, DocumentStatus FROM document WHERE DocumentID=@p0 AND ShopID=@p1", objCnn, documentId, documentShopId)
             If dt.Rows.Count = 0 Then
                 resultText = "Request document not found"
-                Return False
-            End If
-            If dt.Rows(0)("DocumentStatus") <> documentStatusId Then
+                functionReturnValue = False
+            ElseIf dt.Rows(0)("DocumentStatus") <> documentStatusId Then
                 resultText = "The status of the request document has changed"
-                Return False
+                functionReturnValue = False
+            Else
+                Dim newDocID As Integer = InsertDocument(documentTypeID, invID, dt.Rows(0)("InventoryID"), documentId, refDocumentShopID)
+                Call CopyDocDetail(documentId, documentShopId, newDocID, invID)
+                functionReturnValue = LoadDocumentDetail(newDocID, invID, False, 0, 0, docData, resultText)
             End If
-            Dim newDocID As Integer = InsertDocument(documentTypeID, invID, dt.Rows(0)("InventoryID"), documentId, refDocumentShopID)
-            Call CopyDocDetail(documentId, documentShopId, newDocID, invID)
-            Return LoadDocumentDetail(newDocID, invID, False, 0, 0, docData, resultText)
+            Return functionReturnValue
         End Function
 
         Private Function InsertDocument(ByVal documentTypeID As Integer, ByVal invID As Integer, ByVal toInvID As Integer, ByVal refDocumentID As Integer, ByVal refDocumentShopID As Integer) As Integer
@@ -108,7 +110,7 @@ Namespace POSInventoryPOROModule
                 "WHERE d.DocumentID=@p0 AND d.ShopID=@p1", objCnn, docID, shopID)
             If dt.Rows.Count = 0 Then
                 resultText = "Document not found"
-                Return False
+                Return False ''ไม่พบเอกสาร docData คงเดิม
             End If
             Dim lines As String = "SELECT dd.DocDetailID, dd.MaterialID, m.MaterialCode, m.MaterialName, dd.UnitLargeID, u.UnitLargeName, dd.Amount FROM docdetail dd " &
                 "INNER JOIN material m ON m.MaterialID=dd.MaterialID INNER JOIN unitlarge u ON u.UnitLargeID=dd.UnitLargeID WHERE dd.DocumentID=@p0 AND dd.ShopID=@p1 ORDER BY dd.DocDetailID"
@@ -153,18 +155,20 @@ Namespace POSInventoryPOROModule
 
         ''draft ที่บันทึกแล้วเป็นสถานะ wait (1) ; dueDate = Nothing ไม่มีวันครบกำหนด
         Function SaveTransferOrRequestDocumentDataIntoDB(ByVal docData As Document_Data, ByVal invID As Integer, ByVal toInvID As Integer, ByVal documentDate As Date, ByVal note As String, ByVal dueDate As Date, ByVal invoiceNo As String, ByRef resultText As String) As Boolean
+            Dim functionReturnValue As Boolean = Nothing
             If toInvID = 0 Then
                 resultText = "Please select the to-inventory"
-                Return False
-            End If
-            If objDB.Execute("UPDATE document SET InventoryID=@p2, ToInventoryID=@p3, DocumentDate=@p4, DueDate=@p5, DocumentNote=@p6, InvoiceRef=@p7, " &
+                functionReturnValue = False
+            ElseIf objDB.Execute("UPDATE document SET InventoryID=@p2, ToInventoryID=@p3, DocumentDate=@p4, DueDate=@p5, DocumentNote=@p6, InvoiceRef=@p7, " &
                     "DocumentStatus=1, UpdateStaffID=@p8, UpdateDate=NOW() WHERE DocumentID=@p0 AND ShopID=@p1 AND DocumentStatus IN (0,1)",
                     objCnn, docData.DocumentID, docData.DocumentShopID, invID, toInvID, documentDate.Date,
                     If(dueDate = Nothing, DBNull.Value, CObj(dueDate.Date)), note, If(invoiceNo, ""), staffID) = 0 Then
                 resultText = "This document can not be saved"
-                Return False
+                functionReturnValue = False
+            Else
+                functionReturnValue = True
             End If
-            Return True
+            Return functionReturnValue
         End Function
 
         Function CancelDocument(ByVal docData As Document_Data, ByRef resultText As String) As Boolean
@@ -177,21 +181,27 @@ Namespace POSInventoryPOROModule
 
         ''เอกสารที่ลงวันที่หลังวันนี้ อนุมัติไม่ได้
         Function Document_CheckValidDateForApproveDocument(ByVal docData As Document_Data, ByRef newDocumentDate As Date, ByRef resultText As String) As Boolean
+            Dim functionReturnValue As Boolean = Nothing
             newDocumentDate = docData.DocumentDate
             If docData.DocumentDate.Date > Date.Today Then
                 resultText = "The document date is after today: it can not be approved"
-                Return False
+                functionReturnValue = False
+            Else
+                functionReturnValue = True
             End If
-            Return True
+            Return functionReturnValue
         End Function
 
         Function ApproveTransferDocumentData(ByVal docData As Document_Data, ByVal newDocumentDate As Date, ByRef resultText As String) As Boolean
+            Dim functionReturnValue As Boolean = Nothing
             If objDB.Execute("UPDATE document SET DocumentStatus=2, DocumentDate=@p2, ApproveStaffID=@p3, ApproveDate=NOW() WHERE DocumentID=@p0 AND ShopID=@p1 AND DocumentStatus=1",
                     objCnn, docData.DocumentID, docData.DocumentShopID, newDocumentDate.Date, staffID) = 0 Then
                 resultText = "Only a document in status wait can be approved"
-                Return False
+                functionReturnValue = False
+            Else
+                functionReturnValue = True
             End If
-            Return True
+            Return functionReturnValue
         End Function
 
         ''วัตถุดิบที่โอนมากกว่าสต๊อกของคลังต้นทาง ณ วันที่เอกสาร
@@ -251,38 +261,42 @@ Namespace POSInventoryPOROModule
         End Function
 
         Private Function CheckDocDetail(ByVal materialID As Integer, ByVal amount As Decimal, ByVal unitID As Integer, ByRef resultText As String) As Boolean
+            Dim functionReturnValue As Boolean = Nothing
             If amount <= 0 Then
                 resultText = "The amount must be more than 0"
-                Return False
-            End If
-            If objDB.List("SELECT 1 FROM materialunit WHERE MaterialID=@p0 AND UnitLargeID=@p1", objCnn, materialID, unitID).Rows.Count = 0 Then
+                functionReturnValue = False
+            ElseIf objDB.List("SELECT 1 FROM materialunit WHERE MaterialID=@p0 AND UnitLargeID=@p1", objCnn, materialID, unitID).Rows.Count = 0 Then
                 resultText = "Please select a material and its unit"
-                Return False
+                functionReturnValue = False
+            Else
+                functionReturnValue = True
             End If
-            Return True
+            Return functionReturnValue
         End Function
 
         Function AddDocDetailForTransferRequest(ByVal docData As Document_Data, ByVal materialID As Integer, ByVal amount As Decimal, ByVal unitID As Integer, ByRef resultText As String) As Boolean
-            If CheckDocDetail(materialID, amount, unitID, resultText) = False Then
-                Return False
+            Dim functionReturnValue As Boolean = CheckDocDetail(materialID, amount, unitID, resultText)
+            If functionReturnValue = True Then
+                objDB.Execute("INSERT INTO docdetail (DocumentID, ShopID, MaterialID, UnitLargeID, Amount) VALUES (@p0, @p1, @p2, @p3, @p4)",
+                    objCnn, docData.DocumentID, docData.DocumentShopID, materialID, unitID, amount)
             End If
-            objDB.Execute("INSERT INTO docdetail (DocumentID, ShopID, MaterialID, UnitLargeID, Amount) VALUES (@p0, @p1, @p2, @p3, @p4)",
-                objCnn, docData.DocumentID, docData.DocumentShopID, materialID, unitID, amount)
-            Return True
+            Return functionReturnValue
         End Function
 
         ''indexList คือลำดับของรายการใน DocDetailList
         Function UpdateDocDetailForTransferRequest(ByVal docData As Document_Data, ByVal indexList As Integer, ByVal materialID As Integer, ByVal amount As Decimal, ByVal unitID As Integer, ByRef resultText As String) As Boolean
+            Dim functionReturnValue As Boolean = Nothing
             If indexList < 0 Or indexList >= docData.DocDetailList.Count Then
                 resultText = "Material line not found"
-                Return False
+                functionReturnValue = False
+            ElseIf CheckDocDetail(materialID, amount, unitID, resultText) = False Then
+                functionReturnValue = False
+            Else
+                objDB.Execute("UPDATE docdetail SET MaterialID=@p0, UnitLargeID=@p1, Amount=@p2 WHERE DocDetailID=@p3 AND DocumentID=@p4 AND ShopID=@p5",
+                    objCnn, materialID, unitID, amount, docData.DocDetailList(indexList).DocDetailID, docData.DocumentID, docData.DocumentShopID)
+                functionReturnValue = True
             End If
-            If CheckDocDetail(materialID, amount, unitID, resultText) = False Then
-                Return False
-            End If
-            objDB.Execute("UPDATE docdetail SET MaterialID=@p0, UnitLargeID=@p1, Amount=@p2 WHERE DocDetailID=@p3 AND DocumentID=@p4 AND ShopID=@p5",
-                objCnn, materialID, unitID, amount, docData.DocDetailList(indexList).DocDetailID, docData.DocumentID, docData.DocumentShopID)
-            Return True
+            Return functionReturnValue
         End Function
 
         Function DeleteDocDetail(ByVal docDetailIDs() As Integer, ByVal docData As Document_Data, ByRef resultText As String) As Boolean
@@ -294,12 +308,15 @@ Namespace POSInventoryPOROModule
                     ids.Add(docDetailID)
                 End If
             Next
+            Dim functionReturnValue As Boolean = Nothing
             If names.Count = 0 Then
                 resultText = "Please select the material lines to delete"
-                Return False
+                functionReturnValue = False
+            Else
+                objDB.Execute("DELETE FROM docdetail WHERE DocumentID=@p0 AND ShopID=@p1 AND DocDetailID IN (" & String.Join(",", names) & ")", objCnn, ids.ToArray)
+                functionReturnValue = True
             End If
-            objDB.Execute("DELETE FROM docdetail WHERE DocumentID=@p0 AND ShopID=@p1 AND DocDetailID IN (" & String.Join(",", names) & ")", objCnn, ids.ToArray)
-            Return True
+            Return functionReturnValue
         End Function
 #End Region
     End Class

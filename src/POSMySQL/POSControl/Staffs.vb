@@ -3,15 +3,18 @@ Imports MySql.Data.MySqlClient
 Namespace POSMySQL.POSControl
     Public Class Staffs
         Public Shared Function StaffInfo(ByVal objDB As CDBUtil, ByVal objCnn As MySqlConnection, ByVal staffID As Integer, ByRef staff As Staff_Data, ByRef resultText As String) As Boolean
+            Dim functionReturnValue As Boolean = Nothing
             Dim dt As DataTable = objDB.List("SELECT StaffFirstName, StaffLastName FROM staffs WHERE StaffID=@p0", objCnn, staffID)
             If dt.Rows.Count = 0 Then
                 resultText = "Staff not found"
-                Return False
+                functionReturnValue = False
+            Else
+                staff = New Staff_Data
+                staff.StaffFirstName = dt.Rows(0)("StaffFirstName")
+                staff.StaffLastName = dt.Rows(0)("StaffLastName")
+                functionReturnValue = True
             End If
-            staff = New Staff_Data
-            staff.StaffFirstName = dt.Rows(0)("StaffFirstName")
-            staff.StaffLastName = dt.Rows(0)("StaffLastName")
-            Return True
+            Return functionReturnValue
         End Function
     End Class
 End Namespace
