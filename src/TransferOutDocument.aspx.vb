@@ -83,6 +83,11 @@ Partial Public Class Inventory_TransferOutDocument
             Else
                 Response.Redirect("../logout.aspx")
             End If
+            ''พนักงานและ role ต้องเป็นของบัญชีที่เข้าสู่ระบบ
+            Dim signedInStaff As New Staff_Data
+            If User.Identity.Name <> staffID.ToString OrElse Staffs.StaffInfo(objDB, objCnn, staffID, signedInStaff, "") = False OrElse signedInStaff.StaffRoleID <> staffRoleID Then
+                Response.Redirect("../logout.aspx")
+            End If
             ''''''''''''''''''''''''''''''''''''''''
             If Not Request.QueryString("DocumentTypeID") Is Nothing And IsNumeric(Request.QueryString("DocumentTypeID")) = True Then
                 DocumentTypeID = CType(Request.QueryString("DocumentTypeID"), Integer)
@@ -917,7 +922,7 @@ Partial Public Class Inventory_TransferOutDocument
         Try
             dtCurrentStock = Documents.CreateDummyCurrentStockByMaterial(objDB, objCnn, StartDate, EndDate, docData.DocumentShopID, materialID)
         Catch ex As Exception
-
+            Throw
         End Try
 
         filter = ""
@@ -1304,11 +1309,14 @@ Partial Public Class Inventory_TransferOutDocument
             Call CheckDocument(staffID, mgs, foundCanEdit, docData)
             Call DisableButton(docData)
             Call ShowReport(docData, FocusControl.Initail)
-
-            Response.Redirect("TransferOutDocument.aspx?Action=1&DocumentID=" & hdfDocumentID.Value & "&DocumentShopID=" & hdfDocumentShopID.Value & pms_url)
         End If
     End Sub
     Protected Sub btnSave_ServerClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnSave.ServerClick
+        ''วันที่ที่ไม่มีในเดือนนั้น (เช่น 30 ก.พ.) บันทึกไม่ได้
+        If RdoDocs_DdlDay.SelectedValue > Date.DaysInMonth(RdoDocs_DdlYear.SelectedValue, RdoDocs_DdlMonth.SelectedValue) Or (RdoDues_DdlDay.SelectedValue > -1 And RdoDues_DdlMonth.SelectedValue > -1 And RdoDues_DdlYear.SelectedValue > -1 AndAlso RdoDues_DdlDay.SelectedValue > Date.DaysInMonth(RdoDues_DdlYear.SelectedValue, RdoDues_DdlMonth.SelectedValue)) Then
+            msgResponse.Text = "This day is not in the month"
+            Exit Sub
+        End If
         Dim documentDate As New Date(CType(RdoDocs_DdlYear.SelectedValue, Integer), CType(RdoDocs_DdlMonth.SelectedValue, Integer), CType(RdoDocs_DdlDay.SelectedValue, Integer))
         Dim mgs As String = ""
         Dim msgError_Validate(2) As String
@@ -1431,7 +1439,7 @@ Partial Public Class Inventory_TransferOutDocument
                 Exit Sub
             End If
         Catch ex As Exception
-
+            msgResponse.Text = ex.Message
         End Try
     End Sub
 
@@ -1618,7 +1626,7 @@ Partial Public Class Inventory_TransferOutDocument
 
         If checkConHQ = True Then
             Dim script As String = ""
-            script = "window.open('SearchMaterials.aspx?Action=" & Request.QueryString("Action") & "&RequestFormID=TransferOutDocument&DocumentID=" & hdfDocumentID.Value & "&DocumentShopID=" & hdfDocumentShopID.Value & pms_url & "','_blank','location=1,status=1,scrollbars=1,width=980,height=600')"
+            script = "window.open('SearchMaterials.aspx?Action=" & Server.UrlEncode(Request.QueryString("Action")) & "&RequestFormID=TransferOutDocument&DocumentID=" & hdfDocumentID.Value & "&DocumentShopID=" & hdfDocumentShopID.Value & pms_url & "','_blank','location=1,status=1,scrollbars=1,width=980,height=600')"
             Page.ClientScript.RegisterStartupScript(Me.GetType(), "KEY", script, True)
         End If
     End Sub

@@ -1,6 +1,6 @@
 <%-- Stand-in for the application's sign-in page, which is not part of this project.
-     GET signs the visitor out and shows a form; POST issues the Forms ticket for the name given,
-     after which the application's pages are opened with their parameters. --%>
+     GET signs the visitor out and shows a form; POST issues the Forms ticket for the staff number
+     given, after which the application's pages are opened with that StaffID and its StaffRoleID. --%>
 <%@ Page Language="C#" %>
 <script runat="server">
     protected void Page_Load(object sender, EventArgs e)
@@ -18,5 +18,5 @@
 <!DOCTYPE html>
 <html><body>
 <asp:Literal ID="signedIn" runat="server" />
-<form method="post">Sign in as <input name="user" /> <button type="submit">Sign in</button></form>
+<form method="post">Sign in as staff number <input name="user" /> <button type="submit">Sign in</button></form>
 </body></html>

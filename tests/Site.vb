@@ -12,12 +12,14 @@ Public Class Site
         Public Html As String
     End Class
 
-    Public Sub New(Optional ByVal signIn As Boolean = True)
+    Public Sub New()
         client = New HttpClient(New HttpClientHandler With {.AllowAutoRedirect = False, .CookieContainer = New CookieContainer})
         client.BaseAddress = New Uri(BaseUrl)
-        If signIn Then
-            Send("logout.aspx", New Dictionary(Of String, String) From {{"user", "tester"}})
-        End If
+    End Sub
+
+    ''เข้าสู่ระบบเป็นพนักงาน staffID ที่ stubs/logout.aspx
+    Public Sub SignIn(ByVal staffID As Integer)
+        Send("logout.aspx", New Dictionary(Of String, String) From {{"user", staffID}})
     End Sub
 
     ''URL ของหน้าแบบที่ส่วนอื่นของโปรแกรมเปิด
@@ -102,9 +104,11 @@ Public Class Site
         End Using
     End Function
 
-    ''พนักงานใหม่ของ role ให้แต่ละเทสต์มีเอกสารที่ทำงานอยู่ของตัวเอง
-    Public Shared Function NewStaff(ByVal roleID As Integer) As Integer
+    ''พนักงานใหม่ของ role ให้แต่ละเทสต์มีเอกสารที่ทำงานอยู่ของตัวเอง และเข้าสู่ระบบเป็นพนักงานนั้น
+    Public Function NewStaff(ByVal roleID As Integer) As Integer
         Scalar("INSERT INTO staffs SELECT MAX(StaffID) + 1, @p0, 'Test', CONCAT('Staff', MAX(StaffID) + 1) FROM staffs", roleID)
-        Return Scalar("SELECT MAX(StaffID) FROM staffs")
+        Dim staffID As Integer = Scalar("SELECT MAX(StaffID) FROM staffs")
+        SignIn(staffID)
+        Return staffID
     End Function
 End Class

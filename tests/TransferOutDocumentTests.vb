@@ -71,7 +71,7 @@ Public Class TransferOutDocumentTests
 
     <Fact>
     Sub OpenPage_RoleWithoutRightCannotCreate()
-        Dim html As String = site.GetPage(Site.PageUrl(Site.NewStaff(2), ""))
+        Dim html As String = site.GetPage(Site.PageUrl(Site.NewStaff(2), "").Replace("StaffRoleID=1", "StaffRoleID=2"))
         Assert.Matches("id=""btnCreateDocument""[^>]*disabled=""disabled""", html)
     End Sub
 
@@ -91,13 +91,19 @@ Public Class TransferOutDocumentTests
     End Sub
 
     <Fact>
-    Sub Refuse_VisitorNotSignedInOrMissingParameter()
-        Dim visitor As New Site(False)
+    Sub Refuse_VisitorNotSignedInMissingParameterOrOtherStaffOrRole()
+        Dim visitor As New Site
         Dim r As Site.Reply = visitor.Send(Site.PageUrl(1, ""))
         Assert.Equal(HttpStatusCode.Found, r.Status)
         Assert.Equal("logout.aspx", r.Location)
-        For Each name As String In {"LangID", "StaffID", "StaffRoleID", "DocumentTypeID", "RequestDocumentTypeID"}
-            r = site.Send(Regex.Replace(Site.PageUrl(1, ""), name & "=\d+&?", ""))
+        Dim staff As Integer = Site.NewStaff(2)
+        Dim url As String = Site.PageUrl(staff, "").Replace("StaffRoleID=1", "StaffRoleID=2")
+        Assert.Equal(HttpStatusCode.OK, site.Send(url).Status)
+        Dim refused As List(Of String) = {"LangID", "StaffID", "StaffRoleID", "DocumentTypeID", "RequestDocumentTypeID"}.Select(Function(name) Regex.Replace(url, name & "=\d+&?", "")).ToList()
+        ''พนักงานอื่น หรือ role อื่นจากของพนักงานที่เข้าสู่ระบบ
+        refused.AddRange({Site.PageUrl(1, ""), Site.PageUrl(staff, "")})
+        For Each refusedUrl As String In refused
+            r = site.Send(refusedUrl)
             Assert.Equal(HttpStatusCode.Found, r.Status)
             Assert.Equal("logout.aspx", r.Location)
         Next
@@ -130,14 +136,23 @@ Public Class TransferOutDocumentTests
     End Sub
 
     <Fact>
-    Sub Save_WithoutToInventoryIsRefused()
-        Dim url As String = WaitDocument(Site.NewStaff(1))
+    Sub Save_RefusesMissingToInventoryAndDayNotInMonth()
+        Dim staff As Integer = Site.NewStaff(1)
+        Dim url As String = WaitDocument(staff)
         Dim r As Site.Reply = site.PostBack(url, site.GetPage(url), "btnSave", Values("ddlToInv", "0", "txtNote", "changed"))
         Assert.Equal(HttpStatusCode.OK, r.Status)
         Assert.Equal("Please select the to-inventory", Site.Span(r.Html, "msgResponse"))
         Dim form As Dictionary(Of String, String) = Site.Fields(site.GetPage(url))
         Assert.Equal("2", form("ddlToInv"))
         Assert.Equal("", form("txtNote"))
+
+        url = CreateDocument(staff)
+        For Each dates In {Values("RdoDocs_DdlDay", "30", "RdoDocs_DdlMonth", "2"), Values("RdoDues_DdlDay", "31", "RdoDues_DdlMonth", "4", "RdoDues_DdlYear", Now.Year)}
+            dates("ddlToInv") = "2"
+            r = site.PostBack(url, site.GetPage(url), "btnSave", dates)
+            Assert.Equal("This day is not in the month", Site.Span(r.Html, "msgResponse"))
+        Next
+        Assert.Equal("Draft", Site.Span(site.GetPage(url), "lbDocumentStatus"))
     End Sub
 
     <Fact>
@@ -299,6 +314,7 @@ Public Class TransferOutDocumentTests
         Assert.Contains("Created by: </span><span>Test  Staff" & staff, html)
         Assert.Contains("Updated by: </span><span>Test  Staff" & staff, html)
 
+        site.SignIn(staff)
         Dim newUrl As String = CreateDocument(staff)
         html = site.GetPage(newUrl & "&OldDocumentID=" & oldForm("hdfDocumentID") & "&OldDocumentShopID=1")
         Assert.Equal({"M001|4.00|Kilogram"}, Site.Lines(html))
@@ -324,6 +340,8 @@ Public Class TransferOutDocumentTests
                           ({"btnPrint", "Report/CrDocRequestAndTransfer.aspx?docID=" & Site.Fields(html)("hdfDocumentID") & "&docShopID=1&docTypeID=6"})}
             Assert.Contains("window.open('" & pair(1), site.PostBack(url, html, pair(0)).Html)
         Next
+        Dim quoted As String = url.Replace("Action=2", "Action=2'")
+        Assert.Contains("window.open('SearchMaterials.aspx?Action=2%27&", site.PostBack(quoted, site.GetPage(quoted), "btnSearchMaterial").Html)
         Try
             Site.Scalar("UPDATE property SET PrintDefaultCystalOrPrintOtherCystal=0")
             Assert.Contains("window.open('Report/CRReportTransferDocument.aspx?viewRPT=3&" & ids & "&selInvID=1&selToInvID=2", site.PostBack(url, html, "btnPrint").Html)

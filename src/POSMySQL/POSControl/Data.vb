@@ -19,6 +19,7 @@ Namespace POSMySQL.POSControl
     End Class
 
     Public Class Staff_Data
+        Public StaffRoleID As Integer
         Public StaffFirstName As String = ""
         Public StaffLastName As String = ""
     End Class
