@@ -23,8 +23,8 @@ Public Class Site
     End Sub
 
     ''URL ของหน้าแบบที่ส่วนอื่นของโปรแกรมเปิด
-    Public Shared Function PageUrl(ByVal staffID As Integer, ByVal extra As String, Optional ByVal langID As Integer = 2, Optional ByVal requestTypeID As Integer = 17) As String
-        Return "TransferOutDocument.aspx?LangID=" & langID & "&StaffID=" & staffID & "&StaffRoleID=1&DocumentTypeID=6&RequestDocumentTypeID=" & requestTypeID & "&InvenID=1" & extra
+    Public Shared Function PageUrl(ByVal staffID As Integer, ByVal extra As String, Optional ByVal langID As Integer = 2, Optional ByVal requestTypeID As Integer = 17, Optional ByVal roleID As Integer = 1) As String
+        Return "TransferOutDocument.aspx?LangID=" & langID & "&StaffID=" & staffID & "&StaffRoleID=" & roleID & "&DocumentTypeID=6&RequestDocumentTypeID=" & requestTypeID & "&InvenID=1" & extra
     End Function
 
     Public Function Send(ByVal url As String, Optional ByVal form As Dictionary(Of String, String) = Nothing) As Reply

@@ -71,7 +71,7 @@ Public Class TransferOutDocumentTests
 
     <Fact>
     Sub OpenPage_RoleWithoutRightCannotCreate()
-        Dim html As String = site.GetPage(Site.PageUrl(Site.NewStaff(2), "").Replace("StaffRoleID=1", "StaffRoleID=2"))
+        Dim html As String = site.GetPage(Site.PageUrl(Site.NewStaff(2), "", roleID:=2))
         Assert.Matches("id=""btnCreateDocument""[^>]*disabled=""disabled""", html)
     End Sub
 
@@ -97,7 +97,7 @@ Public Class TransferOutDocumentTests
         Assert.Equal(HttpStatusCode.Found, r.Status)
         Assert.Equal("logout.aspx", r.Location)
         Dim staff As Integer = Site.NewStaff(2)
-        Dim url As String = Site.PageUrl(staff, "").Replace("StaffRoleID=1", "StaffRoleID=2")
+        Dim url As String = Site.PageUrl(staff, "", roleID:=2)
         Assert.Equal(HttpStatusCode.OK, site.Send(url).Status)
         Dim refused As List(Of String) = {"LangID", "StaffID", "StaffRoleID", "DocumentTypeID", "RequestDocumentTypeID"}.Select(Function(name) Regex.Replace(url, name & "=\d+&?", "")).ToList()
         ''พนักงานอื่น หรือ role อื่นจากของพนักงานที่เข้าสู่ระบบ
