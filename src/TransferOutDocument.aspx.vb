@@ -1078,74 +1078,64 @@ Partial Public Class Inventory_TransferOutDocument
 #End Region
 #Region "Function"
     Function AddMaterialInDocDetial(ByVal materialId As Integer, ByVal Amount As Decimal, ByVal UnitId As Integer, ByRef resultText As String) As Boolean
-        Dim functionReturnValue As Boolean = Nothing
         If LoadNewDocument(CType(Request.QueryString("DocumentShopID"), Integer), CType(Request.QueryString("DocumentID"), Integer), CType(Request.QueryString("OldDocumentShopID"), Integer), CType(Request.QueryString("OldDocumentID"), Integer), resultText) = True Then
             If objInv.AddDocDetailForTransferRequest(docData, materialId, Amount, UnitId, resultText) = False Then
-                functionReturnValue = False
+                Return False
             Else
-                functionReturnValue = True
+                Return True
             End If
         Else
-            functionReturnValue = False
+            Return False
         End If
-        Return functionReturnValue
     End Function
 
     Function UpdateMaterialInDocDetial(ByVal indexList As Integer, ByVal materialId As Integer, ByVal Amount As Decimal, ByVal UnitId As Integer, ByRef resultText As String) As Boolean
-        Dim functionReturnValue As Boolean = Nothing
         If LoadNewDocument(CType(Request.QueryString("DocumentShopID"), Integer), CType(Request.QueryString("DocumentID"), Integer), CType(Request.QueryString("OldDocumentShopID"), Integer), CType(Request.QueryString("OldDocumentID"), Integer), resultText) = True Then
             If objInv.UpdateDocDetailForTransferRequest(docData, indexList, materialId, Amount, UnitId, resultText) = False Then
-                functionReturnValue = False
+                Return False
             Else
-                functionReturnValue = True
+                Return True
             End If
 
         Else
-            functionReturnValue = False
+            Return False
         End If
-        Return functionReturnValue
     End Function
 
     Function DeleteMaterialInDocDetail(ByVal docDetailId() As Integer, ByRef resultText As String) As Boolean
-        Dim functionReturnValue As Boolean = Nothing
         If LoadNewDocument(CType(Request.QueryString("DocumentShopID"), Integer), CType(Request.QueryString("DocumentID"), Integer), CType(Request.QueryString("OldDocumentShopID"), Integer), CType(Request.QueryString("OldDocumentID"), Integer), resultText) = True Then
             If objInv.DeleteDocDetail(docDetailId, docData, resultText) = True Then
-                functionReturnValue = True
+                Return True
             Else
-                functionReturnValue = False
+                Return False
             End If
         Else
-            functionReturnValue = False
+            Return False
         End If
-        Return functionReturnValue
 
     End Function
 
     Function SearchMaterialByCodeAndName(ByVal docData As Document_Data, ByVal searchCode As String, ByRef resultText As String) As List(Of ListMaterialDetail_Data)
         Dim resultList As New List(Of ListMaterialDetail_Data)
         objInv.Material_GetMaterialByCode(searchCode, docData, resultList, resultText)
-        Dim functionReturnValue As List(Of ListMaterialDetail_Data) = resultList
-        Return functionReturnValue
+        Return resultList
     End Function
     Function StaffInfo(ByVal staffId As Integer) As String
         Dim rsltText As String = ""
         Dim objStaff As Staff_Data = Nothing
 
-        Dim functionReturnValue As String = ""
         If Staffs.StaffInfo(objDB, objCnn, staffId, objStaff, rsltText) = True Then
-            functionReturnValue = objStaff.StaffFirstName & "  " & objStaff.StaffLastName
+            Return objStaff.StaffFirstName & "  " & objStaff.StaffLastName
 
         Else
-            functionReturnValue = ""
+            Return ""
         End If
 
-        Return functionReturnValue
     End Function
 
 #End Region
 #Region "Buttom Function"
     Function CreateNewDocument(ByRef resultText As String) As Boolean
-        Dim functionReturnValue As Boolean = Nothing
         Dim selInvID As Integer = 0
 
         If ddlInv.SelectedValue = -1 Then
@@ -1156,16 +1146,14 @@ Partial Public Class Inventory_TransferOutDocument
         If objInv.NewTransferDocument(DocumentTypeID, selInvID, docData, resultText) = True Then
             hdfDocumentID.Value = docData.DocumentID
             hdfDocumentShopID.Value = docData.DocumentShopID
-            functionReturnValue = True
+            Return True
         Else
             hdfDocumentID.Value = docData.DocumentID
             hdfDocumentShopID.Value = docData.DocumentShopID
-            functionReturnValue = False
+            Return False
         End If
-        Return functionReturnValue
     End Function
     Function CreateNewDocument(ByVal documentId As Integer, ByVal documentShopId As Integer, ByVal documentStatusId As Integer, ByVal refDocumentShopID As Integer, ByRef resultText As String) As Boolean
-        Dim functionReturnValue As Boolean = Nothing
         Dim selInvID As Integer = 0
         If ddlInv.SelectedValue = -1 Then
             selInvID = InvId
@@ -1175,92 +1163,80 @@ Partial Public Class Inventory_TransferOutDocument
         If objInv.NewTransferDocument(DocumentTypeID, selInvID, documentId, documentShopId, documentStatusId, refDocumentShopID, docData, resultText) = True Then
             hdfDocumentID.Value = docData.DocumentID
             hdfDocumentShopID.Value = docData.DocumentShopID
-            functionReturnValue = True
+            Return True
         Else
             hdfDocumentID.Value = docData.DocumentID
             hdfDocumentShopID.Value = docData.DocumentShopID
-            functionReturnValue = False
+            Return False
         End If
 
-        Return functionReturnValue
     End Function
 
     Function SaveDocument(ByVal inventoryID As Integer, ByVal toventoryID As Integer, ByVal DocumentDate As Date, ByVal note As String, ByVal invoiceNo As String, ByVal DueDate As Date, ByRef resultText As String) As Boolean
-        Dim functionReturnValue As Boolean = Nothing
         If objInv.SaveTransferOrRequestDocumentDataIntoDB(docData, inventoryID, toventoryID, DocumentDate, note, DueDate, invoiceNo, resultText) = True Then
             hdfDocumentID.Value = docData.DocumentID
             hdfDocumentShopID.Value = docData.DocumentShopID
-            functionReturnValue = True
+            Return True
         Else
             hdfDocumentID.Value = docData.DocumentID
             hdfDocumentShopID.Value = docData.DocumentShopID
-            functionReturnValue = False
+            Return False
         End If
-        Return functionReturnValue
     End Function
 
     Function CancelDocment(ByRef docData As Document_Data, ByRef resultText As String) As Boolean
-        Dim functionReturnValue As Boolean = Nothing
         If objInv.CancelDocument(docData, resultText) = True Then
             hdfDocumentID.Value = docData.DocumentID
             hdfDocumentShopID.Value = docData.DocumentShopID
-            functionReturnValue = True
+            Return True
         Else
             hdfDocumentID.Value = docData.DocumentID
             hdfDocumentShopID.Value = docData.DocumentShopID
-            functionReturnValue = False
+            Return False
         End If
-        Return functionReturnValue
     End Function
 
     Function ApproveDocument(ByRef docData As Document_Data, ByRef resultText As String) As Boolean
-        Dim functionReturnValue As Boolean = Nothing
         Dim newDocumentDate As Date
         If CheckApproveDateDocument(docData, newDocumentDate, resultText) = True Then
             If objInv.ApproveTransferDocumentData(docData, newDocumentDate, resultText) = True Then
                 hdfDocumentID.Value = docData.DocumentID
                 hdfDocumentShopID.Value = docData.DocumentShopID
-                functionReturnValue = True
+                Return True
             Else
                 hdfDocumentID.Value = docData.DocumentID
                 hdfDocumentShopID.Value = docData.DocumentShopID
-                functionReturnValue = False
+                Return False
             End If
         Else
-            functionReturnValue = False
+            Return False
         End If
-        Return functionReturnValue
     End Function
 
     Function CheckApproveDateDocument(ByRef docData As Document_Data, ByRef newDocumentDate As Date, ByRef resultText As String) As Boolean
-        Dim functionReturnValue As Boolean = Nothing
 
         If objInv.Document_CheckValidDateForApproveDocument(docData, newDocumentDate, resultText) = False Then
             newDocumentDate = docData.DocumentDate
-            functionReturnValue = False
+            Return False 'if return = false, can edit date from to approve
         Else
             If docData.DocumentDate = newDocumentDate Then
                 newDocumentDate = docData.DocumentDate
             Else
                 newDocumentDate = newDocumentDate
             End If
-            functionReturnValue = True
+            Return True
         End If
-        Return functionReturnValue 'if return = false, can edit date from to approve
     End Function
 
     Function CheckMaterialInSockForTransfer(ByVal docData As Document_Data, ByRef dtMaterialInStock As List(Of MaterialTransferAndCurrentAmount_Data)) As Boolean
-        Dim functionReturnValue As Boolean = Nothing
         If objInv.CheckMaterialInStockEnoughForTransferDocument(docData, dtMaterialInStock) = True Then
-            functionReturnValue = True
+            Return True
         Else
-            functionReturnValue = False
+            Return False
         End If
-        Return functionReturnValue
     End Function
 
     Function CheckDocument(ByVal StaffID As Integer, ByRef resultText As String, ByRef foundDocument As Boolean, ByRef docData As Document_Data) As Boolean
-        Dim functionReturnValue As Boolean = Nothing
         If objInv.SearchWorkingDocumentForThisStaff(StaffID, DocumentTypeID, foundDocument, docData, resultText) = True Then
             If docData.DocumentStatus = 0 Then
                 objInv.CancelDocument(docData, resultText)
@@ -1268,27 +1244,24 @@ Partial Public Class Inventory_TransferOutDocument
             End If
             hdfDocumentID.Value = docData.DocumentID
             hdfDocumentShopID.Value = docData.DocumentShopID
-            functionReturnValue = True
+            Return True
         Else
             hdfDocumentID.Value = docData.DocumentID
             hdfDocumentShopID.Value = docData.DocumentShopID
-            functionReturnValue = False
+            Return False
         End If
-        Return functionReturnValue
     End Function
 
     Function LoadNewDocument(ByVal ShopID As Integer, ByVal DocID As Integer, ByVal oldShopID As Integer, ByVal oldDocID As Integer, ByRef resultText As String) As Boolean
-        Dim functionReturnValue As Boolean = Nothing
         If objInv.LoadDocumentDetail(DocID, ShopID, False, oldDocID, oldShopID, docData, resultText) = True Then
             hdfDocumentID.Value = docData.DocumentID
             hdfDocumentShopID.Value = docData.DocumentShopID
-            functionReturnValue = True
+            Return True
         Else
             hdfDocumentID.Value = docData.DocumentID
             hdfDocumentShopID.Value = docData.DocumentShopID
-            functionReturnValue = False
+            Return False
         End If
-        Return functionReturnValue
     End Function
 
 #End Region

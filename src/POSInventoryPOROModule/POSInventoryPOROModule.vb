@@ -76,20 +76,18 @@ Namespace POSInventoryPOROModule
 
         ''สร้างเอกสารโอนจากเอกสารขอโอนที่ยังมีสถานะ documentStatusId
         Function NewTransferDocument(ByVal documentTypeID As Integer, ByVal invID As Integer, ByVal documentId As Integer, ByVal documentShopId As Integer, ByVal documentStatusId As Integer, ByVal refDocumentShopID As Integer, ByRef docData As Document_Data, ByRef resultText As String) As Boolean
-            Dim functionReturnValue As Boolean = Nothing
             Dim dt As DataTable = objDB.List("SELECT InventoryID, DocumentStatus FROM document WHERE DocumentID=@p0 AND ShopID=@p1", objCnn, documentId, documentShopId)
             If dt.Rows.Count = 0 Then
                 resultText = "Request document not found"
-                functionReturnValue = False
+                Return False
             ElseIf dt.Rows(0)("DocumentStatus") <> documentStatusId Then
                 resultText = "The status of the request document has changed"
-                functionReturnValue = False
+                Return False
             Else
                 Dim newDocID As Integer = InsertDocument(documentTypeID, invID, dt.Rows(0)("InventoryID"), documentId, refDocumentShopID)
                 Call CopyDocDetail(documentId, documentShopId, newDocID, invID)
-                functionReturnValue = LoadDocumentDetail(newDocID, invID, False, 0, 0, docData, resultText)
+                Return LoadDocumentDetail(newDocID, invID, False, 0, 0, docData, resultText)
             End If
-            Return functionReturnValue
         End Function
 
         Private Function InsertDocument(ByVal documentTypeID As Integer, ByVal invID As Integer, ByVal toInvID As Integer, ByVal refDocumentID As Integer, ByVal refDocumentShopID As Integer) As Integer
@@ -155,20 +153,18 @@ Namespace POSInventoryPOROModule
 
         ''draft ที่บันทึกแล้วเป็นสถานะ wait (1) ; dueDate = Nothing ไม่มีวันครบกำหนด
         Function SaveTransferOrRequestDocumentDataIntoDB(ByVal docData As Document_Data, ByVal invID As Integer, ByVal toInvID As Integer, ByVal documentDate As Date, ByVal note As String, ByVal dueDate As Date, ByVal invoiceNo As String, ByRef resultText As String) As Boolean
-            Dim functionReturnValue As Boolean = Nothing
             If toInvID = 0 Then
                 resultText = "Please select the to-inventory"
-                functionReturnValue = False
+                Return False
             ElseIf objDB.Execute("UPDATE document SET InventoryID=@p2, ToInventoryID=@p3, DocumentDate=@p4, DueDate=@p5, DocumentNote=@p6, InvoiceRef=@p7, " &
                     "DocumentStatus=1, UpdateStaffID=@p8, UpdateDate=NOW() WHERE DocumentID=@p0 AND ShopID=@p1 AND DocumentStatus IN (0,1)",
                     objCnn, docData.DocumentID, docData.DocumentShopID, invID, toInvID, documentDate.Date,
                     If(dueDate = Nothing, DBNull.Value, CObj(dueDate.Date)), note, If(invoiceNo, ""), staffID) = 0 Then
                 resultText = "This document can not be saved"
-                functionReturnValue = False
+                Return False
             Else
-                functionReturnValue = True
+                Return True
             End If
-            Return functionReturnValue
         End Function
 
         Function CancelDocument(ByVal docData As Document_Data, ByRef resultText As String) As Boolean
@@ -181,27 +177,23 @@ Namespace POSInventoryPOROModule
 
         ''เอกสารที่ลงวันที่หลังวันนี้ อนุมัติไม่ได้
         Function Document_CheckValidDateForApproveDocument(ByVal docData As Document_Data, ByRef newDocumentDate As Date, ByRef resultText As String) As Boolean
-            Dim functionReturnValue As Boolean = Nothing
             newDocumentDate = docData.DocumentDate
             If docData.DocumentDate.Date > Date.Today Then
                 resultText = "The document date is after today: it can not be approved"
-                functionReturnValue = False
+                Return False
             Else
-                functionReturnValue = True
+                Return True
             End If
-            Return functionReturnValue
         End Function
 
         Function ApproveTransferDocumentData(ByVal docData As Document_Data, ByVal newDocumentDate As Date, ByRef resultText As String) As Boolean
-            Dim functionReturnValue As Boolean = Nothing
             If objDB.Execute("UPDATE document SET DocumentStatus=2, DocumentDate=@p2, ApproveStaffID=@p3, ApproveDate=NOW() WHERE DocumentID=@p0 AND ShopID=@p1 AND DocumentStatus=1",
                     objCnn, docData.DocumentID, docData.DocumentShopID, newDocumentDate.Date, staffID) = 0 Then
                 resultText = "Only a document in status wait can be approved"
-                functionReturnValue = False
+                Return False
             Else
-                functionReturnValue = True
+                Return True
             End If
-            Return functionReturnValue
         End Function
 
         ''วัตถุดิบที่โอนมากกว่าสต๊อกของคลังต้นทาง ณ วันที่เอกสาร
@@ -261,42 +253,38 @@ Namespace POSInventoryPOROModule
         End Function
 
         Private Function CheckDocDetail(ByVal materialID As Integer, ByVal amount As Decimal, ByVal unitID As Integer, ByRef resultText As String) As Boolean
-            Dim functionReturnValue As Boolean = Nothing
             If amount <= 0 Then
                 resultText = "The amount must be more than 0"
-                functionReturnValue = False
+                Return False
             ElseIf objDB.List("SELECT 1 FROM materialunit WHERE MaterialID=@p0 AND UnitLargeID=@p1", objCnn, materialID, unitID).Rows.Count = 0 Then
                 resultText = "Please select a material and its unit"
-                functionReturnValue = False
+                Return False
             Else
-                functionReturnValue = True
+                Return True
             End If
-            Return functionReturnValue
         End Function
 
         Function AddDocDetailForTransferRequest(ByVal docData As Document_Data, ByVal materialID As Integer, ByVal amount As Decimal, ByVal unitID As Integer, ByRef resultText As String) As Boolean
-            Dim functionReturnValue As Boolean = CheckDocDetail(materialID, amount, unitID, resultText)
-            If functionReturnValue = True Then
+            Dim validDetail As Boolean = CheckDocDetail(materialID, amount, unitID, resultText)
+            If validDetail = True Then
                 objDB.Execute("INSERT INTO docdetail (DocumentID, ShopID, MaterialID, UnitLargeID, Amount) VALUES (@p0, @p1, @p2, @p3, @p4)",
                     objCnn, docData.DocumentID, docData.DocumentShopID, materialID, unitID, amount)
             End If
-            Return functionReturnValue
+            Return validDetail
         End Function
 
         ''indexList คือลำดับของรายการใน DocDetailList
         Function UpdateDocDetailForTransferRequest(ByVal docData As Document_Data, ByVal indexList As Integer, ByVal materialID As Integer, ByVal amount As Decimal, ByVal unitID As Integer, ByRef resultText As String) As Boolean
-            Dim functionReturnValue As Boolean = Nothing
             If indexList < 0 Or indexList >= docData.DocDetailList.Count Then
                 resultText = "Material line not found"
-                functionReturnValue = False
+                Return False
             ElseIf CheckDocDetail(materialID, amount, unitID, resultText) = False Then
-                functionReturnValue = False
+                Return False
             Else
                 objDB.Execute("UPDATE docdetail SET MaterialID=@p0, UnitLargeID=@p1, Amount=@p2 WHERE DocDetailID=@p3 AND DocumentID=@p4 AND ShopID=@p5",
                     objCnn, materialID, unitID, amount, docData.DocDetailList(indexList).DocDetailID, docData.DocumentID, docData.DocumentShopID)
-                functionReturnValue = True
+                Return True
             End If
-            Return functionReturnValue
         End Function
 
         Function DeleteDocDetail(ByVal docDetailIDs() As Integer, ByVal docData As Document_Data, ByRef resultText As String) As Boolean
@@ -308,15 +296,13 @@ Namespace POSInventoryPOROModule
                     ids.Add(docDetailID)
                 End If
             Next
-            Dim functionReturnValue As Boolean = Nothing
             If names.Count = 0 Then
                 resultText = "Please select the material lines to delete"
-                functionReturnValue = False
+                Return False
             Else
                 objDB.Execute("DELETE FROM docdetail WHERE DocumentID=@p0 AND ShopID=@p1 AND DocDetailID IN (" & String.Join(",", names) & ")", objCnn, ids.ToArray)
-                functionReturnValue = True
+                Return True
             End If
-            Return functionReturnValue
         End Function
 #End Region
     End Class
