@@ -1221,8 +1221,6 @@ Partial Public Class Inventory_TransferOutDocument
         Else
             If docData.DocumentDate = newDocumentDate Then
                 newDocumentDate = docData.DocumentDate
-            Else
-                newDocumentDate = newDocumentDate
             End If
             Return True
         End If
@@ -1391,7 +1389,7 @@ Partial Public Class Inventory_TransferOutDocument
 
                 Else
                     msgResponse.Text = msg
-                    Dim foundCanEdit As Boolean = Nothing
+                    Dim foundCanEdit As Boolean
                     Call CheckDocument(staffID, msg, foundCanEdit, docData)
                     Call DisableButton(docData)
                     Call ShowReport(docData, FocusControl.Initail)
@@ -1402,7 +1400,7 @@ Partial Public Class Inventory_TransferOutDocument
                     Response.Redirect("TransferOutDocument.aspx?Action=2&DocumentID=" & hdfDocumentID.Value & "&DocumentShopID=" & hdfDocumentShopID.Value & pms_url)
                 Else
                     msgResponse.Text = msg
-                    Dim foundCanEdit As Boolean = Nothing
+                    Dim foundCanEdit As Boolean
                     Call CheckDocument(staffID, msg, foundCanEdit, docData)
                     Call DisableButton(docData)
                     Call ShowReport(docData, FocusControl.Initail)
